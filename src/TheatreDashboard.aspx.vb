@@ -50,6 +50,18 @@ Partial Class Theatre_TheatreDashboard
             End If
         End If
     End Sub
+    ''' <summary>
+    ''' Next and Prev step the page number kept in hidCurpage (empty is page 1) and redraw the
+    ''' dashboard for it.
+    ''' </summary>
+    Protected Sub btnNext_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNext.ServerClick, btnPrev.ServerClick
+        nDashPgCount = Math.Max(Val(hidCurpage.Value), 1) + IIf(sender Is btnNext, 1, -1)
+        hidCurpage.Value = nDashPgCount
+        Dim dtuserGrpcode As DataTable = New TheaterBLL().GetgroupCodeForUser(Session("UserCode"), Session("HoCode"))
+        If Not IsNothing(dtuserGrpcode) AndAlso dtuserGrpcode.Rows.Count > 0 Then
+            DrawDashboard(dtuserGrpcode.Rows(0).Item("GRP_KEY"), "TH", nDashPgCount)
+        End If
+    End Sub
     Private Sub DrawDashboard(ByVal GrpCode As Object, ByVal ModuleName As String, ByVal nDashpgCount As Integer)
         Dim dtDbSettings As DataTable = New TheaterBLL().GetDashboardSettings(GrpCode, ModuleName)
         Dim i, nDbCntOnPage As Integer
@@ -216,10 +228,10 @@ Partial Class Theatre_TheatreDashboard
                 stbTable.Append("<td><p>" & HtmlText(StrConv(drow("SRC_DESC").ToString.Trim, VbStrConv.ProperCase)) & "</p></td>")
                 stbTable.Append("<td align='center'><p>" & HtmlText(drow("CNT").ToString.Trim) & "</p></td>")
                 stbTable.Append("</tr>")
-                ' The check runs before the increment, so at most LastValue rows are written; a
-                ' LastValue of 0 or less still writes one row.
-                If nRowCount >= LastValue Then Exit For
+                ' The check runs after the increment, so at most LastValue rows are written and
+                ' nRowCount - 1 counts them; a LastValue of 0 or less still writes one row.
                 nRowCount = nRowCount + 1
+                If nRowCount > LastValue Then Exit For
             Next
             stbTable.Append("</table>")
         End If
