@@ -16,5 +16,6 @@ mkdir -p run
 nohup fastcgi-mono-server4 /applications=/:"$PWD/src" /socket=tcp:127.0.0.1:9000 > run/fastcgi.log 2>&1 &
 echo $! > run/fastcgi.pid
 nginx -p "$PWD/" -c nginx.conf
-until curl -sf -o /dev/null http://127.0.0.1:8080/Login.aspx; do sleep 1; done
+for i in $(seq 120); do curl -sf -o /dev/null http://127.0.0.1:8080/Login.aspx && break; sleep 1; done
+curl -sf -o /dev/null http://127.0.0.1:8080/Login.aspx
 echo "Dashboard: http://127.0.0.1:8080/Theatre/TheatreDashboard.aspx (sign in first at http://127.0.0.1:8080/Login.aspx)"
