@@ -43,11 +43,17 @@ Partial Class Theatre_TheatreDashboard
                 Dim objHMCDesc As Object = dtMH.Select("MH_CODE='" & Session("HoCode") & "'")(0).Item("MHC_DESC")
                 Session("HoName") = objHMCDesc
             End If
-            Dim dtuserGrpcode As DataTable = New TheaterBLL().GetgroupCodeForUser(Session("UserCode"), Session("HoCode"))
-            If Not IsNothing(dtuserGrpcode) AndAlso dtuserGrpcode.Rows.Count > 0 Then
-                ' Only the first group returned for the user drives which panels are shown.
-                DrawDashboard(dtuserGrpcode.Rows(0).Item("GRP_KEY"), "TH", nDashPgCount)
-            End If
+            DrawUserDashboard()
+        End If
+    End Sub
+    ''' <summary>
+    ''' Draws page nDashPgCount of the panels of the user's first group.
+    ''' </summary>
+    Private Sub DrawUserDashboard()
+        Dim dtuserGrpcode As DataTable = New TheaterBLL().GetgroupCodeForUser(Session("UserCode"), Session("HoCode"))
+        If Not IsNothing(dtuserGrpcode) AndAlso dtuserGrpcode.Rows.Count > 0 Then
+            ' Only the first group returned for the user drives which panels are shown.
+            DrawDashboard(dtuserGrpcode.Rows(0).Item("GRP_KEY"), "TH", nDashPgCount)
         End If
     End Sub
     ''' <summary>
@@ -57,10 +63,7 @@ Partial Class Theatre_TheatreDashboard
     Protected Sub btnNext_ServerClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnNext.ServerClick, btnPrev.ServerClick
         nDashPgCount = Math.Max(Val(hidCurpage.Value), 1) + IIf(sender Is btnNext, 1, -1)
         hidCurpage.Value = nDashPgCount
-        Dim dtuserGrpcode As DataTable = New TheaterBLL().GetgroupCodeForUser(Session("UserCode"), Session("HoCode"))
-        If Not IsNothing(dtuserGrpcode) AndAlso dtuserGrpcode.Rows.Count > 0 Then
-            DrawDashboard(dtuserGrpcode.Rows(0).Item("GRP_KEY"), "TH", nDashPgCount)
-        End If
+        DrawUserDashboard()
     End Sub
     Private Sub DrawDashboard(ByVal GrpCode As Object, ByVal ModuleName As String, ByVal nDashpgCount As Integer)
         Dim dtDbSettings As DataTable = New TheaterBLL().GetDashboardSettings(GrpCode, ModuleName)
