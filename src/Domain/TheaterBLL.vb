@@ -38,6 +38,12 @@ Public Class TheaterBLL
         End Select
         Return Nothing
     End Function
+    ''' <summary>
+    ''' Runs a query over BOOKINGS for the hospital and the period of that type.
+    ''' </summary>
+    Private Shared Function GetPeriodData(ByVal sSql As String, ByVal HoCode As Object, ByVal Type As Object) As DataTable
+        Return GetDataTable(sSql, HoCode, PeriodStart(Type), Date.Today)
+    End Function
     Public Function GetgroupCodeForUser(ByVal UserCode As Object, ByVal HoCode As Object) As DataTable
         Return GetDataTable("SELECT grp_key FROM user_group WHERE user_code = @p0 AND mh_code = @p1 ORDER BY grp_key", UserCode, HoCode)
     End Function
@@ -46,20 +52,20 @@ Public Class TheaterBLL
             " FROM group_dashboard g JOIN dashboard d ON d.db_code = g.db_code WHERE g.grp_key = @p0 AND d.module_name = @p1 ORDER BY g.display_order", GrpCode, ModuleName)
     End Function
     Public Function GetTheatreBookingAndCancelDashBoardData(ByVal HoCode As Object, ByVal Type As Object) As DataTable
-        Return GetDataTable("SELECT t.thc_desc, COUNT(*) AS sbooking, COUNT(*) FILTER (WHERE b.status = 'CANCELLED') AS scancel" & BOOKINGS &
-            " GROUP BY t.thc_code, t.thc_desc ORDER BY t.thc_desc", HoCode, PeriodStart(Type), Date.Today)
+        Return GetPeriodData("SELECT t.thc_desc, COUNT(*) AS sbooking, COUNT(*) FILTER (WHERE b.status = 'CANCELLED') AS scancel" & BOOKINGS &
+            " GROUP BY t.thc_code, t.thc_desc ORDER BY t.thc_desc", HoCode, Type)
     End Function
     Public Function GetTOP10Surgeries(ByVal HoCode As Object, ByVal Type As Object) As DataTable
-        Return GetDataTable("SELECT s.src_desc, COUNT(*) AS cnt" & BOOKINGS & " AND b.status <> 'CANCELLED'" &
-            " GROUP BY s.src_code, s.src_desc ORDER BY cnt DESC, s.src_desc LIMIT 10", HoCode, PeriodStart(Type), Date.Today)
+        Return GetPeriodData("SELECT s.src_desc, COUNT(*) AS cnt" & BOOKINGS & " AND b.status <> 'CANCELLED'" &
+            " GROUP BY s.src_code, s.src_desc ORDER BY cnt DESC, s.src_desc LIMIT 10", HoCode, Type)
     End Function
     Public Function GetDiagnosisWiseSurgeryDetails(ByVal HoCode As Object, ByVal Type As Object) As DataTable
-        Return GetDataTable("SELECT i.icc_alias, i.icc_desc, COUNT(*) AS cnt" & BOOKINGS &
-            " GROUP BY i.icc_code, i.icc_alias, i.icc_desc ORDER BY i.icc_alias", HoCode, PeriodStart(Type), Date.Today)
+        Return GetPeriodData("SELECT i.icc_alias, i.icc_desc, COUNT(*) AS cnt" & BOOKINGS &
+            " GROUP BY i.icc_code, i.icc_alias, i.icc_desc ORDER BY i.icc_alias", HoCode, Type)
     End Function
     Public Function GetDoctorWiseSurgeryCompletedDetails(ByVal HoCode As Object, ByVal Type As Object) As DataTable
-        Return GetDataTable("SELECT d.aliasname, d.doctorname, COUNT(*) AS cnt" & BOOKINGS & " AND b.status = 'COMPLETED'" &
-            " GROUP BY d.doc_code, d.aliasname, d.doctorname ORDER BY d.aliasname", HoCode, PeriodStart(Type), Date.Today)
+        Return GetPeriodData("SELECT d.aliasname, d.doctorname, COUNT(*) AS cnt" & BOOKINGS & " AND b.status = 'COMPLETED'" &
+            " GROUP BY d.doc_code, d.aliasname, d.doctorname ORDER BY d.aliasname", HoCode, Type)
     End Function
 End Class
 End Namespace
