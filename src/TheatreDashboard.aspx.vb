@@ -31,7 +31,6 @@ Partial Class Theatre_TheatreDashboard
 
         _genFun.CheckSession()
         If Not Me.Page.IsPostBack Then
-            Dim tbll As New TheaterBLL
             ' Expects HoCode in session; if it is missing, the ToString call throws before the
             ' length test.
             If Len(Session("HoCode").ToString.Trim) > 0 Then
@@ -40,8 +39,7 @@ Partial Class Theatre_TheatreDashboard
                 Dim dtMH As DataTable = New IndentBLL().GetMultiHospitalList("", "", "")
                 ' Takes the first row that matches, so the session hospital code must exist in the
                 ' list or the index throws.
-                Dim objHMCDesc As Object = dtMH.Select("MH_CODE='" & Session("HoCode") & "'")(0).Item("MHC_DESC")
-                Session("HoName") = objHMCDesc
+                Session("HoName") = dtMH.Select("MH_CODE='" & Session("HoCode") & "'")(0).Item("MHC_DESC")
             End If
             DrawUserDashboard()
         End If
