@@ -73,9 +73,8 @@ Partial Class Theatre_TheatreDashboard
         i = 0
         If Not IsNothing(dtDbSettings) AndAlso dtDbSettings.Rows.Count > 0 Then
             Dim nRowsCount As Integer = dtDbSettings.Rows.Count
-            ' The paging buttons only matter when there are more panels than fit on one page,
-            ' which holds four.
-            If nRowsCount > 4 Then
+            ' The paging buttons only matter when there are more panels than fit on one page.
+            If nRowsCount > nTotCntOnpg Then
                 Me.divButtons.Style.Remove("display")
             Else
                 Me.divButtons.Style.Add("display", "none")
