@@ -200,7 +200,7 @@ Partial Class Theatre_TheatreDashboard
     End Function
     <WebMethod()> _
     Public Shared Function TOP10SURGERIES(ByVal Type As String, ByVal LastValue As String) As Dictionary(Of String, String)
-        Dim dttOP10Surgeries As New DataTable
+        Dim dtTop10Surgeries As New DataTable
         Dim stbTable As New StringBuilder
         Dim sdate As String
         Dim nRowCount As Integer = 1
@@ -214,15 +214,15 @@ Partial Class Theatre_TheatreDashboard
             sdate = New GenFunction().GetDateString(Date.Now.Date.AddDays(-30), "dd/MM/yyyy") & " - " & New GenFunction().GetDateString(Date.Now.Date, "dd/MM/yyyy")
         End If
         stbTable.Append("<input type='hidden' id='txtDtStr' value='" & Trim(sdate) & "' />")
-        dttOP10Surgeries = New TheaterBLL().GetTOP10Surgeries(HttpContext.Current.Session("HoCode"), Type)
-        If Not IsNothing(dttOP10Surgeries) AndAlso dttOP10Surgeries.Rows.Count > 0 Then
+        dtTop10Surgeries = New TheaterBLL().GetTOP10Surgeries(HttpContext.Current.Session("HoCode"), Type)
+        If Not IsNothing(dtTop10Surgeries) AndAlso dtTop10Surgeries.Rows.Count > 0 Then
             stbTable.Append("<table id='tblprocedures' class='gradienttable' width='100%' border='0' cellpadding='0' cellspacing='1' style='color:black !important;'>")
             stbTable.Append("<thead><tr bgcolor='#e3e3e3'>")
             stbTable.Append("<th><p>Rank#</p></th>")
             stbTable.Append("<th align='left'><p>Surgery</p></th>")
             stbTable.Append("<th><p>Count</p></th>")
             stbTable.Append("</tr></thead>")
-            For Each drow As DataRow In dttOP10Surgeries.Rows
+            For Each drow As DataRow In dtTop10Surgeries.Rows
                 stbTable.Append("<tr>")
                 stbTable.Append("<td align='center'><p>" & nRowCount & "</p></td>")
                 stbTable.Append("<td><p>" & HtmlText(StrConv(drow("SRC_DESC").ToString.Trim, VbStrConv.ProperCase)) & "</p></td>")
